@@ -161,4 +161,59 @@ Partial Public Class OEUpdtSQT
     ''' Defaults to False until set.
     ''' </summary>
     Private CreateSOrder As Boolean
+
+    ''' <summary>
+    ''' Shows the quotation whose number is in vochno, or a blank one where there is none.
+    ''' </summary>
+    Private Sub InitReco()
+        Dim myDT As DataTable = getdata(dsnCompType, dsnCompStr, "select a.*,c.acctdesc from glmast a left join oecustomers c on c.acctcode=a.corrcode where a.brancode=@p0 and a.vochtype=@p1 and a.vochno=@p2", sBranCode, vochtype.Text, vochno.Text)
+        ' A new row of the result holds DBNull in every column: a blank quotation.
+        Dim row As DataRow = myDT.NewRow()
+        If myDT.Rows.Count > 0 Then row = myDT.Rows(0) Else vochno.Text = ""
+        vochdate.Value = If(IsDBNull(row("vochdate")), mCurrDate, row("vochdate"))
+        corrcode.Text = row("corrcode").ToString
+        corrdesc.Text = row("acctdesc").ToString
+        custname.Text = row("custname").ToString
+        address.Text = row("address").ToString
+        contpers.Text = row("contpers").ToString
+        telno.Text = row("telno").ToString
+        emailid.Text = row("emailid").ToString
+        refno.Text = row("refno").ToString
+        remarks.Text = row("remarks").ToString
+        spterms.Text = row("spterms").ToString
+        userid.Text = row("entruser").ToString
+        projdesc.SelectedValue = row("projcode")
+        isCancel.Visible = Val(row("iscancel").ToString) > 0
+        PopulateDataGridView()
+        RefrTotal()
+        ActiForm()
+    End Sub
+
+    Private Sub RefrForm()
+        InitReco()
+    End Sub
+
+    ''' <summary>
+    ''' While AddMode is above 0 the fields and lines take entry, to be saved or undone; else the
+    ''' other jobs are open, each where its right is given.
+    ''' </summary>
+    Private Sub ActiForm()
+        Dim entry As Boolean = AddMode > 0
+        For Each ctl As Control In New Control() {vochdate, corrcode, h_corrcode, custname, address, contpers, telno, emailid, refno, remarks, spterms, projdesc, BAdd, BDel}
+            ctl.Enabled = entry
+        Next
+        DataGridView1.ReadOnly = Not entry
+        cmdSav.Enabled = entry
+        cmdRev.Enabled = entry
+        cmdNew.Enabled = Not entry And AlowAdd
+        cmdCopy.Enabled = Not entry And AlowAdd
+        cmdEdt.Enabled = Not entry And AlowEdt
+        cmdDel.Enabled = Not entry And AlowDel
+        cmdPrvw1.Enabled = Not entry And AlowPrnt
+        cmdPrvw2.Enabled = Not entry And AlowPrnt
+        cmdPrvw3.Enabled = Not entry And AlowPrnt
+        cmdPrev.Enabled = Not entry
+        cmdNext.Enabled = Not entry
+        cmdSOrd.Enabled = Not entry
+    End Sub
 End Class
