@@ -5,7 +5,7 @@ Partial Public Class OEUpdtSQT
     Inherits System.Windows.Forms.Form
 
 #Region " Cancellation Document Codes "
-    Private Sub cmdDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDel.Click
         TabControl1.SelectedTab = TabPage1
         If AddMode = Nothing Then
             Dim rs As Object = VB.MsgBox("Are You Sure, Cancel this document ?", VB.MsgBoxStyle.YesNo, "Question")

@@ -3,7 +3,7 @@ Imports System.Math
 Partial Public Class OEUpdtSQT
     Inherits System.Windows.Forms.Form
 
-    Private Sub cmdsav_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cmdsav_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSav.Click
         Dim desg As String, serlno As Double
     Dim ntranno As Double, vmrrnumb As String
     Dim irow As Integer
@@ -272,13 +272,13 @@ Partial Public Class OEUpdtSQT
 
 End Sub
 
-Private Sub cmdrev_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+Private Sub cmdrev_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdRev.Click
 
     CurRec = VariantType.Empty : AddMode = VariantType.Empty
     InitReco()
 End Sub
 
-Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCopy.Click
     vochno.Text = "**NEW**"
     vochdate.Value = mCurrDate
     sordno.Text = ""

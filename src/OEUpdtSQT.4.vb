@@ -1,7 +1,7 @@
 Partial Public Class OEUpdtSQT
     Inherits System.Windows.Forms.Form
 
-    Private Sub cmdPrev_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdPrev_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrev.Click
         TabControl1.SelectedTab = TabPage1
         Dim myDT As DataTable
         Dim mVochno As String = ""
@@ -23,7 +23,7 @@ Partial Public Class OEUpdtSQT
         End If
     End Sub
 
-    Private Sub cmdNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNext.Click
         TabControl1.SelectedTab = TabPage1
         Dim myDT As DataTable
         Dim mVochno As String = ""
@@ -45,7 +45,7 @@ Partial Public Class OEUpdtSQT
         End If
     End Sub
 
-    Private Sub cmdext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExt.Click
         Me.Close()
     End Sub
 
@@ -61,14 +61,14 @@ Partial Public Class OEUpdtSQT
         End If
     End Sub
 
-    Private Sub h_corrcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub h_corrcode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles h_corrcode.Click
         If AddMode >= 1 Then
             corrcode.Text = HelpShow("CUSTCODE", Me.Name, corrcode.Text, "acctcode", "")
             corrcode.Focus()
         End If
     End Sub
 
-    Private Sub corrcode_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub corrcode_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles corrcode.KeyDown
         If AddMode >= 1 Then
             Select Case e.KeyCode
                 Case Keys.F2
@@ -78,7 +78,7 @@ Partial Public Class OEUpdtSQT
         End If
     End Sub
 
-    Private Sub corrcode_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub corrcode_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles corrcode.LostFocus
         corrdesc.Text = ""
         Dim myDT As DataTable
 
@@ -170,11 +170,11 @@ Partial Public Class OEUpdtSQT
         FindGrid.DataSource = dtFindHelpData.DefaultView
     End Sub
 
-    Private Sub TabPage2_Enter(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TabPage2_Enter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabPage2.Enter
         Find_Now()
     End Sub
 
-    Private Sub FindNow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub FindNow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FindNow.Click
         Find_Now()
     End Sub
 
@@ -194,23 +194,23 @@ Partial Public Class OEUpdtSQT
         End If
     End Sub
 
-    Private Sub FindAcct_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub FindAcct_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FindAcct.TextChanged
         Find_Now()
     End Sub
 
-    Private Sub FindItem_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub FindItem_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FindItem.TextChanged
         Find_Now()
     End Sub
 
-    Private Sub FindAcctcode_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub FindAcctcode_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Findacctcode.TextChanged
         Find_Now()
     End Sub
 
-    Private Sub Finditemcode_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Finditemcode_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles finditemcode.TextChanged
         Find_Now()
     End Sub
 
-    Private Sub Findvochno_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Findvochno_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles findvochno.TextChanged
         Find_Now()
     End Sub
 
@@ -219,7 +219,7 @@ Partial Public Class OEUpdtSQT
         On Error GoTo 0
     End Sub
 
-    Private Sub BAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BAdd.Click
         On Error Resume Next
         With DataGridView1
             .Rows.Add(New Object() {1.0 + Val(DataGridView1.Rows.Count.ToString)})
@@ -229,7 +229,7 @@ Partial Public Class OEUpdtSQT
         DataGridView1.Focus()
     End Sub
 
-    Private Sub BDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BDel.Click
         On Error Resume Next
         If Not (DataGridView1.CurrentRow.IsNewRow) Then
             DataGridView1.Rows.Remove(DataGridView1.CurrentRow)

@@ -43,11 +43,11 @@ Partial Public Class OEUpdtSQT
         Next
 
     End Sub
-    Private Sub DataGridView1_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs)
+    Private Sub DataGridView1_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewDataErrorEventArgs) Handles DataGridView1.DataError
         e.Cancel = True
     End Sub
 
-    Private Sub DataGridView1_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub DataGridView1_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellClick
         If AddMode < 1 Then Exit Sub
         With DataGridView1
             If .Rows.Count < 1 Then Exit Sub
@@ -104,7 +104,7 @@ Partial Public Class OEUpdtSQT
         End With
         
     End Sub
-    Private Sub DataGridView1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub DataGridView1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DataGridView1.KeyDown
         If AddMode < 1 Then Exit Sub
         Select Case e.KeyCode
             Case Keys.F2

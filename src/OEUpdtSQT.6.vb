@@ -9,7 +9,7 @@ Partial Public Class OEUpdtSQT
         Return Convert.ToString(value).Replace("'", "''")
     End Function
 
-    Private Sub DataGridView1_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub DataGridView1_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellEndEdit
         ' Lookups and recalculation run only while AddMode is above 0. The totals are refreshed
         ' after any edit in that mode, even when the grid is read-only.
         If AddMode > 0 Then
@@ -116,7 +116,7 @@ Partial Public Class OEUpdtSQT
         End If
     End Sub
 
-    Private Sub DataGridView1_UserDeletedRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowEventArgs)
+    Private Sub DataGridView1_UserDeletedRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowEventArgs) Handles DataGridView1.UserDeletedRow
         RefrTotal()
     End Sub
 
@@ -143,15 +143,15 @@ Partial Public Class OEUpdtSQT
         On Error GoTo 0
     End Sub
 
-    Private Sub cmdPrnt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdPrnt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrvw2.Click
         RefrPrnt(2)
     End Sub
 
-    Private Sub cmdPrvw_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdPrvw_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrvw1.Click
         RefrPrnt(1)
     End Sub
 
-    Private Sub cmdPrvw3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdPrvw3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrvw3.Click
         RefrPrnt(3)
     End Sub
 
@@ -229,7 +229,7 @@ Partial Public Class OEUpdtSQT
     Private Sub cmdCreateSO_Click(ByVal sender As Object, ByVal e As System.EventArgs)
     End Sub
 
-    Private Sub cmdSOrd_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cmdSOrd_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSOrd.Click
         ' A sales order can be started only when the form is not in add mode.
         If AddMode <= 0 Then
             Dim AsmInfo, AsmType As Type
@@ -265,7 +265,7 @@ Partial Public Class OEUpdtSQT
         End If
     End Sub
 
-    Private Sub FindGrid_DoubleClick1(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub FindGrid_DoubleClick1(ByVal sender As Object, ByVal e As System.EventArgs) Handles FindGrid.DoubleClick
         Dim dgFind As DataGridView
         Dim sVocNo As String = ""
         Dim mRow As Integer

@@ -163,6 +163,34 @@ Partial Public Class OEUpdtSQT
     Private CreateSOrder As Boolean
 
     ''' <summary>
+    ''' Quotations are of type QT. The rights come from the ACCESS letters: A add, E edit, D cancel,
+    ''' P print.
+    ''' </summary>
+    Private Sub OEUpdtSQT_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        mCurrDate = Today
+        vochtype.Text = "QT"
+        AlowAdd = InStr(sAccess, "A") > 0
+        AlowEdt = InStr(sAccess, "E") > 0
+        AlowDel = InStr(sAccess, "D") > 0
+        AlowPrnt = InStr(sAccess, "P") > 0
+        projdesc.DisplayMember = "projdesc"
+        projdesc.ValueMember = "projcode"
+        projdesc.DataSource = getdata(dsnCompType, dsnCompStr, "select projcode,projdesc from projects order by projdesc")
+        vochno.Text = ""
+        InitReco()
+    End Sub
+
+    Private Sub cmdNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdNew.Click
+        vochno.Text = ""
+        InitReco()
+        cmdFind_Click(sender, e)
+    End Sub
+
+    Private Sub cmdEdt_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdEdt.Click
+        AddMode = VariantType.Null : ActiForm()
+    End Sub
+
+    ''' <summary>
     ''' Shows the quotation whose number is in vochno, or a blank one where there is none.
     ''' </summary>
     Private Sub InitReco()
