@@ -7,7 +7,7 @@ Namespace CrystalDecisions.Windows.Forms
         Inherits UserControl
 
         Private ReadOnly Heading As New Label With {.Name = "Heading", .Dock = DockStyle.Top, .AutoSize = True}
-        Private ReadOnly Rows As New DataGridView With {.Name = "Rows", .Dock = DockStyle.Fill, .ReadOnly = True}
+        Private ReadOnly Rows As New DataGridView With {.Name = "Rows", .Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False}
         Private mReportSource As Object
 
         Public Sub New()
