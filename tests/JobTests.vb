@@ -119,11 +119,13 @@ Public Class JobTests
         Dim number = SaveNew("C001", ("I001", "2", "100"), ("I002", "3", "10"))
         frm.cmdEdt.PerformClick()
         frm.remarks.Text = "Revised"
+        frm.projdesc.SelectedValue = 2
         frm.DataGridView1.CurrentCell = frm.DataGridView1.Rows(0).Cells("itemcode")
         frm.BDel.PerformClick()
-        frm.cmdSav.PerformClick()
+        Answering(Sub() frm.cmdSav.PerformClick())
         Assert.Equal(number, frm.vochno.Text)
         Assert.Equal("Revised", Rows("select remarks from glmast where vochno=@p0", number).Rows(0)(0))
+        Assert.Equal("Warehouse Fit-out", frm.projdesc.Text)
         Assert.Equal({"I002"}, Rows("select itemcode from ictran where vochno=@p0", number).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
     End Sub
 
@@ -162,7 +164,7 @@ Public Class JobTests
         frm.cmdCopy.PerformClick()
         Assert.Equal("**NEW**", frm.vochno.Text)
         Assert.Equal("Blue Harbour Ltd", frm.custname.Text)
-        frm.cmdSav.PerformClick()
+        Answering(Sub() frm.cmdSav.PerformClick())
         Assert.NotEqual(first, frm.vochno.Text)
         Assert.Equal(2, Rows("select * from ictran where vochno=@p0", frm.vochno.Text).Rows.Count)
         Assert.Equal("C002", Rows("select corrcode from glmast where vochno=@p0", frm.vochno.Text).Rows(0)(0))
