@@ -14,7 +14,7 @@ Module Ui
         For Each table In {"glmast", "ictran", "gltran"}
             Assert.Equal("", exec_sql(dsnCompType, dsnCompStr, "delete from " & table))
         Next
-        Dim frm As New OEUpdtSQT With {.Text = "Sales Quotation"}
+        Dim frm As New OEUpdtSQT
         frm.Show()
         Return frm
     End Function
