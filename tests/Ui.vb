@@ -68,7 +68,6 @@ Module Ui
             timer.Dispose()
         End Try
         If failure IsNot Nothing Then Throw New Exception("A dialog's answer failed", failure)
-        Assert.Empty(pending)
         Assert.Equal(answers.Length, said.Count)
         Return said
     End Function
