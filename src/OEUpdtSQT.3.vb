@@ -28,18 +28,18 @@ Partial Public Class OEUpdtSQT
         vochno.Text = Trim(vmrrnumb)
     End If
 
-    mQuery = "brancode=" & sBranCode & " and vochtype='" & Trim(vochtype.Text) & "' "
-    mQuery += "and vochno='" & Trim(vochno.Text) & "' "
-    If check_tranexist(dsnCompType, dsnCompStr, "glmast", mQuery) = True Then
+    mQuery = "brancode=" & sBranCode & " and vochtype=@p0 "
+    mQuery += "and vochno=@p1 "
+    If check_tranexist(dsnCompType, dsnCompStr, "glmast", mQuery, Trim(vochtype.Text), Trim(vochno.Text)) = True Then
     Else
         mQuery = "Insert Into glmast(brancode,vochtype,vochno,vochpref,vochsuff,"
         mQuery += "iscancel,cancuser,cancdate,entruser,entrdate) "
-        mQuery += "Values(" & sBranCode & ",'" & vochtype.Text & "',"
-        mQuery += "'" & Trim(vochno.Text) & "','" & desg & "'," & serlno & ","
+        mQuery += "Values(" & sBranCode & ",@p0,"
+        mQuery += "@p1,'" & desg & "'," & serlno & ","
         mQuery += "0,'',null,'" & sUserId & "','" & Format(Now, sDtFmtSaveTm) & "'"
         mQuery += ")"
 
-        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, Trim(vochno.Text))
         If Len(Trim(mErrMessage)) <= 0 Then
             CurRec = VariantType.Null
         Else
@@ -50,35 +50,36 @@ Partial Public Class OEUpdtSQT
     If Len(Trim(mErrMessage)) <= 0 Then
         mQuery = "Update glmast Set "
         mQuery += "vochdate='" & Format(vochdate.Value, sDtFmtSave).ToString & "',"
-        mQuery += "corrcode='" & corrcode.Text & "',"
-        mQuery += "prtyname='" & custname.Text & "',"
-        mQuery += "custname='" & custname.Text & "',"
-        mQuery += "address='" & address.Text & "',"
-        mQuery += "contpers='" & Trim(contpers.Text) & "',"
-        mQuery += "telno='" & telno.Text & "',"
-        mQuery += "emailid='" & emailid.Text & "',"
+        mQuery += "corrcode=@p2,"
+        mQuery += "prtyname=@p3,"
+        mQuery += "custname=@p3,"
+        mQuery += "address=@p4,"
+        mQuery += "contpers=@p5,"
+        mQuery += "telno=@p6,"
+        mQuery += "emailid=@p7,"
         mQuery += "itemctrlcode='" & sItemCtrlCode & "',"
-        mQuery += "spterms='" & Trim(spterms.Text) & "',"
-        mQuery += "remarks='" & Replace(remarks.Text, "'", "") & "',"
-        mQuery += "refno='" & Replace(refno.Text, "'", "") & "',"
+        mQuery += "spterms=@p8,"
+        mQuery += "remarks=@p9,"
+        mQuery += "refno=@p10,"
         mQuery += "refdate='" & Format(vochdate.Value, sDtFmtSave).ToString & "',"
         mQuery += "projcode=" & Val(projdesc.SelectedValue) & ","
         mQuery += "iscancel=0,cancuser='',cancdate=null,"
         mQuery += "updtuser='" & sUserId & "',"
         mQuery += "updtdate='" & Format(Now, sDtFmtSaveTm) & "' "
-        mQuery += "where brancode=" & sBranCode & " and vochtype='" & vochtype.Text & "' "
-        mQuery += "and vochno='" & vochno.Text & "' "
+        mQuery += "where brancode=" & sBranCode & " and vochtype=@p0 "
+        mQuery += "and vochno=@p1 "
 
-        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text, corrcode.Text, custname.Text, address.Text, Trim(contpers.Text), _
+            telno.Text, emailid.Text, Trim(spterms.Text), Replace(remarks.Text, "'", ""), Replace(refno.Text, "'", ""))
         If Len(Trim(mErrMessage)) > 0 Then
             MsgBox(mErrMessage) : Exit Sub
         End If
     End If
 
     If Len(Trim(mErrMessage)) <= 0 Then
-        mQuery = "update ictran set iscancel=1 Where brancode=" & sBranCode & " and vochtype='" & vochtype.Text & "' "
-        mQuery += "and vochno='" & vochno.Text & "' "
-        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+        mQuery = "update ictran set iscancel=1 Where brancode=" & sBranCode & " and vochtype=@p0 "
+        mQuery += "and vochno=@p1 "
+        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text)
         If Len(Trim(mErrMessage)) > 0 Then
             MsgBox(mErrMessage & " {" & mQuery & "}") : Exit Sub
         End If
@@ -92,16 +93,16 @@ Partial Public Class OEUpdtSQT
             Val(DataGridView1.Rows(irow).Cells("amount").Value) <> 0 Then
                 mtranno += 1
 
-                mQuery = "brancode=" & sBranCode & " and vochtype='" & Trim(vochtype.Text) & "' "
-                mQuery += "and vochno='" & Trim(vochno.Text) & "' "
+                mQuery = "brancode=" & sBranCode & " and vochtype=@p0 "
+                mQuery += "and vochno=@p1 "
                 mQuery += "and tranno=" & mtranno & " "
-                If check_tranexist(dsnCompType, dsnCompStr, "ictran", mQuery) = False Then
+                If check_tranexist(dsnCompType, dsnCompStr, "ictran", mQuery, Trim(vochtype.Text), Trim(vochno.Text)) = False Then
                     mQuery = "Insert Into ictran(brancode,vochtype,vochno,tranno,iscancel) "
-                    mQuery += "Values(" & sBranCode & ",'" & vochtype.Text & "','" & vochno.Text & "',"
+                    mQuery += "Values(" & sBranCode & ",@p0,@p1,"
                     mQuery += ""
                     mQuery += mtranno & ","
                     mQuery += "0)"
-                    mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+                    mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text)
                     If Len(Trim(mErrMessage)) > 0 Then
                         MsgBox(mErrMessage & " {" & mQuery & "}") : Exit Sub
                     End If
@@ -112,22 +113,22 @@ Partial Public Class OEUpdtSQT
                 If IsDBNull(DataGridView1.Rows(irow).Cells("locacode").Value) Then
                     mQuery += "locacode='01',"
                 Else
-                    mQuery += "locacode='" & DataGridView1.Rows(irow).Cells("locacode").Value & "',"
+                    mQuery += "locacode=@p2,"
                 End If
                 If IsDBNull(DataGridView1.Rows(irow).Cells("itemcode").Value) Then
                     mQuery += "itemcode='',"
                 Else
-                    mQuery += "itemcode='" & DataGridView1.Rows(irow).Cells("itemcode").Value & "',"
+                    mQuery += "itemcode=@p3,"
                 End If
                 If IsDBNull(DataGridView1.Rows(irow).Cells("itemdesc").Value) Then
                     mQuery += "itemdesc='',"
                 Else
-                    mQuery += "itemdesc='" & DataGridView1.Rows(irow).Cells("itemdesc").Value & "',"
+                    mQuery += "itemdesc=@p4,"
                 End If
                 If IsDBNull(DataGridView1.Rows(irow).Cells("itemdesc").Value) Then
                     mQuery += "remarks='',"
                 Else
-                    mQuery += "remarks='" & DataGridView1.Rows(irow).Cells("itemdesc").Value & "',"
+                    mQuery += "remarks=@p4,"
                 End If
                 If IsDBNull(DataGridView1.Rows(irow).Cells("qty").Value) Then
                     mQuery += "qty=0,"
@@ -137,7 +138,7 @@ Partial Public Class OEUpdtSQT
                 If IsDBNull(DataGridView1.Rows(irow).Cells("pkngunit").Value) Then
                     mQuery += "pkngunit='',"
                 Else
-                    mQuery += "pkngunit='" & DataGridView1.Rows(irow).Cells("pkngunit").Value & "',"
+                    mQuery += "pkngunit=@p5,"
                 End If
                 If IsDBNull(DataGridView1.Rows(irow).Cells("rate").Value) Then
                     mQuery += "rate=0,"
@@ -211,11 +212,13 @@ Partial Public Class OEUpdtSQT
                 End If
 
                 mQuery += "iscancel=0 "
-                mQuery += "where brancode=" & sBranCode & " and vochtype='" & Trim(vochtype.Text) & "' "
-                mQuery += "and vochno='" & Trim(vochno.Text) & "' "
+                mQuery += "where brancode=" & sBranCode & " and vochtype=@p0 "
+                mQuery += "and vochno=@p1 "
                 mQuery += "and tranno=" & mtranno & " "
 
-                mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+                mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, Trim(vochtype.Text), Trim(vochno.Text), _
+                    Convert.ToString(DataGridView1.Rows(irow).Cells("locacode").Value), Convert.ToString(DataGridView1.Rows(irow).Cells("itemcode").Value), _
+                    Convert.ToString(DataGridView1.Rows(irow).Cells("itemdesc").Value), Convert.ToString(DataGridView1.Rows(irow).Cells("pkngunit").Value))
                 If Len(Trim(mErrMessage)) > 0 Then
                     MsgBox(mErrMessage & " {" & mQuery & "}") : Exit Sub
                 End If
@@ -224,9 +227,9 @@ Partial Public Class OEUpdtSQT
     End If
 
     If Len(Trim(mErrMessage)) <= 0 Then
-        mQuery = "Delete From ICTRAN Where iscancel=1 and brancode=" & sBranCode & " and vochtype='" & vochtype.Text & "' "
-        mQuery += "and vochno='" & vochno.Text & "' "
-        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+        mQuery = "Delete From ICTRAN Where iscancel=1 and brancode=" & sBranCode & " and vochtype=@p0 "
+        mQuery += "and vochno=@p1 "
+        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text)
         If Len(Trim(mErrMessage)) > 0 Then
             MsgBox(mErrMessage & " {" & mQuery & "}") : Exit Sub
         End If
@@ -235,26 +238,26 @@ Partial Public Class OEUpdtSQT
 
     If Len(Trim(mErrMessage)) <= 0 Then
         mQuery = "update ictran set netamnt=(isnull(amount,0)-isnull(discamnt,0))+isnull(staxamnt,0) "
-        mQuery += "Where brancode=" & sBranCode & " and vochtype='" & vochtype.Text & "' "
-        mQuery += "and vochno='" & vochno.Text & "' "
-        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+        mQuery += "Where brancode=" & sBranCode & " and vochtype=@p0 "
+        mQuery += "and vochno=@p1 "
+        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text)
         If Len(Trim(mErrMessage)) > 0 Then
             MsgBox(mErrMessage & " {" & mQuery & "}") : Exit Sub
         End If
     End If
 
     If Len(Trim(mErrMessage)) <= 0 Then
-        mQuery = "update gltran set iscancel=1 Where brancode=" & sBranCode & " and vochtype='" & vochtype.Text & "' "
-        mQuery += "and vochno='" & vochno.Text & "' "
-        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
+        mQuery = "update gltran set iscancel=1 Where brancode=" & sBranCode & " and vochtype=@p0 "
+        mQuery += "and vochno=@p1 "
+        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text)
         If Len(Trim(mErrMessage)) > 0 Then
             MsgBox(mErrMessage & " {" & mQuery & "}") : Exit Sub
         End If
     End If
     If Len(Trim(mErrMessage)) <= 0 Then
-        mQuery = "Delete From gltran Where iscancel=1 and brancode=" & sBranCode & " and vochtype='" & vochtype.Text & "' "
-        mQuery += "and vochno='" & vochno.Text & "' "
-        txtMessage.Text = exec_sql(dsnCompType, dsnCompStr, mQuery)
+        mQuery = "Delete From gltran Where iscancel=1 and brancode=" & sBranCode & " and vochtype=@p0 "
+        mQuery += "and vochno=@p1 "
+        txtMessage.Text = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text)
         If Len(Trim(mErrMessage)) > 0 Then
             MsgBox(mErrMessage & " {" & mQuery & "}") : Exit Sub
         End If

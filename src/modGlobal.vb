@@ -53,8 +53,8 @@ Public Module modGlobal
         Return dt
     End Function
 
-    Public Function check_tranexist(ByVal mType As String, ByVal mConnStr As String, ByVal mTable As String, ByVal mCond As String) As Boolean
-        Return getdata(mType, mConnStr, "select 1 from " & mTable & " where " & mCond & " limit 1").Rows.Count > 0
+    Public Function check_tranexist(ByVal mType As String, ByVal mConnStr As String, ByVal mTable As String, ByVal mCond As String, ByVal ParamArray mParams() As Object) As Boolean
+        Return getdata(mType, mConnStr, "select 1 from " & mTable & " where " & mCond & " limit 1", mParams).Rows.Count > 0
     End Function
 
     ''' <summary>The next serial of this branch's documents of a type and prefix: 1 for the first.</summary>

@@ -119,12 +119,15 @@ Public Class JobTests
         Dim number = SaveNew("C001", ("I001", "2", "100"), ("I002", "3", "10"))
         frm.cmdEdt.PerformClick()
         frm.remarks.Text = "Revised"
+        frm.custname.Text = "O'Neil Builders"
         frm.projdesc.SelectedValue = 2
         frm.DataGridView1.CurrentCell = frm.DataGridView1.Rows(0).Cells("itemcode")
         frm.BDel.PerformClick()
+        Enter(frm, 0, "itemdesc", "Cable for Smith's site")
         Answering(Sub() frm.cmdSav.PerformClick())
         Assert.Equal(number, frm.vochno.Text)
         Assert.Equal("Revised", Rows("select remarks from glmast where vochno=@p0", number).Rows(0)(0))
+        Assert.Equal({"O'Neil Builders", "Cable for Smith's site"}, {frm.custname.Text, frm.DataGridView1.Rows(0).Cells("itemdesc").Value})
         Assert.Equal("Warehouse Fit-out", frm.projdesc.Text)
         Assert.Equal({"I002"}, Rows("select itemcode from ictran where vochno=@p0", number).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
     End Sub
