@@ -257,7 +257,7 @@ Partial Public Class OEUpdtSQT
     If Len(Trim(mErrMessage)) <= 0 Then
         mQuery = "Delete From gltran Where iscancel=1 and brancode=" & sBranCode & " and vochtype=@p0 "
         mQuery += "and vochno=@p1 "
-        txtMessage.Text = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text)
+        mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text)
         If Len(Trim(mErrMessage)) > 0 Then
             MsgBox(mErrMessage & " {" & mQuery & "}") : Exit Sub
         End If
