@@ -93,16 +93,19 @@ Partial Public Class OEUpdtSQT
                 custname.Text = Trim(corrdesc.Text)
 
                 If IsDBNull(myDT.Rows(0)("address")) Then
+                    address.Text = ""
                 Else
                     address.Text = Trim(myDT.Rows(0)("address"))
                 End If
 
                 If IsDBNull(myDT.Rows(0)("telno")) Then
+                    telno.Text = ""
                 Else
                     telno.Text = Trim(myDT.Rows(0)("telno"))
                 End If
 
                 If IsDBNull(myDT.Rows(0)("emailid")) Then
+                    emailid.Text = ""
                 Else
                     emailid.Text = Trim(myDT.Rows(0)("emailid"))
                 End If
