@@ -217,7 +217,9 @@ Partial Public Class OEUpdtSQT
         With MyChild
             .CrystalReportViewer1.ReportSource = RptDoc
             .ShowDialog()
+            .Dispose()
         End With
+        RptDoc.Dispose()
     End Sub
 
     Private Sub corrcode_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -1,7 +1,9 @@
 ' Stand-in for Crystal Reports' ReportDocument: it keeps the data and the parameter values it is
-' given, so that CrystalReportViewer can show them. It renders nothing.
+' given, so that CrystalReportViewer can show them, until it is disposed. It renders nothing.
 Namespace CrystalDecisions.CrystalReports.Engine
     Public Class ReportDocument
+        Inherits System.ComponentModel.Component
+
         Friend DataSource As DataTable
         Friend ParameterValues As New SortedDictionary(Of Integer, Object)
 
