@@ -8,7 +8,7 @@ Partial Public Class OEUpdtSQT
     Dim ntranno As Double, vmrrnumb As String
     Dim irow As Integer
         RefrTotal()
-    misErrors = VariantType.Empty
+    misErrors = 0
         If misErrors <= 0 And IsDBNull(vochdate.Value) = True Then
             MsgBox("Date not properly entered!", MsgBoxStyle.OkOnly, "WARNING")
             misErrors += 1
@@ -19,7 +19,7 @@ Partial Public Class OEUpdtSQT
 
     txtMessage.Text = ""
         mErrMessage = ""
-    misErrors = VariantType.Empty : desg = "" : serlno = 0
+    misErrors = 0 : desg = "" : serlno = 0
 
     vmrrnumb = ""
     If Len(Trim(vochno.Text)) <= 0 Or vochno.Text = "**NEW**" Then
@@ -41,7 +41,7 @@ Partial Public Class OEUpdtSQT
 
         mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, Trim(vochno.Text))
         If Len(Trim(mErrMessage)) <= 0 Then
-            CurRec = VariantType.Null
+            CurRec = 1
         Else
             MsgBox(mErrMessage & " {" & mQuery & "}") : Exit Sub
         End If
@@ -268,7 +268,7 @@ Partial Public Class OEUpdtSQT
         MsgBox("Saving Failed ...... " & Trim(mErrMessage))
     Else
         mCurrDate = vochdate.Value
-        AddMode = VariantType.Empty : CurRec = VariantType.Null
+        AddMode = 0 : CurRec = 1
         RefrForm()
         ActiForm()
     End If
@@ -277,7 +277,7 @@ End Sub
 
 Private Sub cmdrev_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdRev.Click
 
-    CurRec = VariantType.Empty : AddMode = VariantType.Empty
+    CurRec = 0 : AddMode = 0
     InitReco()
 End Sub
 
@@ -285,7 +285,7 @@ Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.EventArgs) H
     vochno.Text = "**NEW**"
     vochdate.Value = mCurrDate
     sordno.Text = ""
-    CurRec = VariantType.Empty : AddMode = VariantType.Null : ActiForm()
+    CurRec = 0 : AddMode = 1 : ActiForm()
 End Sub
 
 #Region " Windows Form Designer generated code "

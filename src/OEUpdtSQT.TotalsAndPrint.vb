@@ -286,9 +286,9 @@ Partial Public Class OEUpdtSQT
         dgFind = Nothing
         If Len(Trim(sVocNo)) = 0 Then Exit Sub
         vochno.Text = sVocNo
-        ' AddMode is reset to vbEmpty (0) before InitReco runs, so the form returns to view mode
-        ' for the chosen voucher.
-        AddMode = vbEmpty : TabControl1.SelectedTab = TabPage1 : InitReco()
+        ' AddMode is reset to 0 before InitReco runs, so the form returns to view mode for the
+        ' chosen voucher.
+        AddMode = 0 : TabControl1.SelectedTab = TabPage1 : InitReco()
     End Sub
 
 End Class

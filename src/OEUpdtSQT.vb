@@ -131,16 +131,12 @@ Partial Public Class OEUpdtSQT
 	Friend WithEvents cmdSOrd As System.Windows.Forms.ToolStripButton
 
     ''' <summary>
-    ''' These are declared as the VariantType enumeration, not as Boolean or Variant. Each holds an
-    ''' Integer-backed enum value that starts at zero (VariantType.Empty) until it is assigned.
+    ''' AddMode is above 0 while the form takes entry, and misErrors counts a save's errors. Each
+    ''' starts at 0 until it is assigned.
     ''' </summary>
-    Dim ActiInit, CurRec, AddMode, misErrors As VariantType
+    Dim ActiInit, CurRec, AddMode, misErrors As Integer
     Dim mQuery As String
-    ''' <summary>
-    ''' Same as above: MaxCode and CurrCode are VariantType enum values, so they hold small integers
-    ''' and not record codes of any other type.
-    ''' </summary>
-    Dim MaxCode, CurrCode As VariantType
+    Dim MaxCode, CurrCode As Integer
     Dim mtranno As Integer
     ''' <summary>
     ''' Stays Nothing until a search fills it. Code that reads it first must allow for that.
@@ -187,7 +183,7 @@ Partial Public Class OEUpdtSQT
     End Sub
 
     Private Sub cmdEdt_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdEdt.Click
-        AddMode = VariantType.Null : ActiForm()
+        AddMode = 1 : ActiForm()
     End Sub
 
     ''' <summary>
