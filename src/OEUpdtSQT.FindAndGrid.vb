@@ -217,7 +217,7 @@ Partial Public Class OEUpdtSQT
         Find_Now()
     End Sub
 
-    Private Sub OEUpdtSLS_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+    Private Sub OEUpdtSQT_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         On Error Resume Next
         On Error GoTo 0
     End Sub

@@ -281,7 +281,7 @@ Private Sub cmdrev_Click(ByVal sender As Object, ByVal e As System.EventArgs) Ha
     InitReco()
 End Sub
 
-Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCopy.Click
+Private Sub cmdCopy_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCopy.Click
     vochno.Text = "**NEW**"
     vochdate.Value = mCurrDate
     sordno.Text = ""

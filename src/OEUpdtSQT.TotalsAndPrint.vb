@@ -143,11 +143,11 @@ Partial Public Class OEUpdtSQT
         On Error GoTo 0
     End Sub
 
-    Private Sub cmdPrnt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrvw2.Click
+    Private Sub cmdPrvw2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrvw2.Click
         RefrPrnt(2)
     End Sub
 
-    Private Sub cmdPrvw_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrvw1.Click
+    Private Sub cmdPrvw1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrvw1.Click
         RefrPrnt(1)
     End Sub
 

@@ -179,7 +179,7 @@ Partial Public Class OEUpdtSQT
     Private Sub cmdNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdNew.Click
         vochno.Text = ""
         InitReco()
-        cmdFind_Click(sender, e)
+        cmdCopy_Click(sender, e)
     End Sub
 
     Private Sub cmdEdt_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdEdt.Click
