@@ -17,13 +17,13 @@ Partial Public Class OEUpdtSQT
                 mQuery = mQuery & "Where brancode=" & sBranCode & " and vochtype='" & vochtype.Text.Replace("'", "''") & "' and vochno='" & vochno.Text.Replace("'", "''") & "' "
                 mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
 
-                If VB.Len(CStr(VB.Trim(mErrMessage))) <= 0 Then
+                If VB.Len(VB.Trim(mErrMessage)) <= 0 Then
                     mQuery = "Update gltran set "
                     mQuery = mQuery & "iscancel=1 "
                     mQuery = mQuery & "Where brancode=" & sBranCode & " and vochtype='" & vochtype.Text.Replace("'", "''") & "' and vochno='" & vochno.Text.Replace("'", "''") & "' "
                     mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                 End If
-                If VB.Len(CStr(VB.Trim(mErrMessage))) <= 0 Then
+                If VB.Len(VB.Trim(mErrMessage)) <= 0 Then
                     mQuery = "Update glmast set "
                     mQuery = mQuery & "iscancel=1,"
                     mQuery = mQuery & "cancuser='" & sUserId & "',"
@@ -32,7 +32,7 @@ Partial Public Class OEUpdtSQT
                     mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                 End If
 
-                If VB.Len(CStr(VB.Trim(mErrMessage))) > 0 Then
+                If VB.Len(VB.Trim(mErrMessage)) > 0 Then
                     misErrors = misErrors + 1
                     txtMessage.Text = mErrMessage
                     MsgBox("Cancellation Failed ...... " & VB.Trim(mErrMessage))

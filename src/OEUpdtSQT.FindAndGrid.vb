@@ -225,7 +225,7 @@ Partial Public Class OEUpdtSQT
     Private Sub BAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BAdd.Click
         On Error Resume Next
         With DataGridView1
-            .Rows.Add(New Object() {1.0 + Val(DataGridView1.Rows.Count.ToString)})
+            .Rows.Add(New Object() {1.0 + DataGridView1.Rows.Count})
             .Rows(.Rows.Count - 1).Cells("locacode").Value = "01"
         End With
         On Error GoTo 0

@@ -49,7 +49,7 @@ Partial Public Class OEUpdtSQT
 
     If Len(Trim(mErrMessage)) <= 0 Then
         mQuery = "Update glmast Set "
-        mQuery += "vochdate='" & Format(vochdate.Value, sDtFmtSave).ToString & "',"
+        mQuery += "vochdate='" & Format(vochdate.Value, sDtFmtSave) & "',"
         mQuery += "corrcode=@p2,"
         mQuery += "prtyname=@p3,"
         mQuery += "custname=@p3,"
@@ -61,7 +61,7 @@ Partial Public Class OEUpdtSQT
         mQuery += "spterms=@p8,"
         mQuery += "remarks=@p9,"
         mQuery += "refno=@p10,"
-        mQuery += "refdate='" & Format(vochdate.Value, sDtFmtSave).ToString & "',"
+        mQuery += "refdate='" & Format(vochdate.Value, sDtFmtSave) & "',"
         mQuery += "projcode=" & Val(projdesc.SelectedValue) & ","
         mQuery += "iscancel=0,cancuser='',cancdate=null,"
         mQuery += "updtuser='" & sUserId & "',"
@@ -109,7 +109,7 @@ Partial Public Class OEUpdtSQT
                 End If
 
                 mQuery = "update ictran set "
-                mQuery += "vochdate='" & Format(vochdate.Value, sDtFmtSave).ToString & "',"
+                mQuery += "vochdate='" & Format(vochdate.Value, sDtFmtSave) & "',"
                 If IsDBNull(DataGridView1.Rows(irow).Cells("locacode").Value) Then
                     mQuery += "locacode='01',"
                 Else
