@@ -168,7 +168,6 @@ Partial Public Class OEUpdtSQT
         End If
         mFindQuery = mFindQuery & "order by a.vochdate,a.vochno "
 
-        dtFindHelpData = New DataTable("FindHelpData")
         dtFindHelpData = getdata(dsnCompType, dsnCompStr, mFindQuery)
         FindGrid.DataSource = dtFindHelpData.DefaultView
     End Sub

@@ -99,7 +99,6 @@ Partial Public Class OEUpdtSQT
                 If check_tranexist(dsnCompType, dsnCompStr, "ictran", mQuery, Trim(vochtype.Text), Trim(vochno.Text)) = False Then
                     mQuery = "Insert Into ictran(brancode,vochtype,vochno,tranno,iscancel) "
                     mQuery += "Values(" & sBranCode & ",@p0,@p1,"
-                    mQuery += ""
                     mQuery += mtranno & ","
                     mQuery += "0)"
                     mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery, vochtype.Text, vochno.Text)

@@ -184,7 +184,7 @@ Partial Public Class OEUpdtSQT
         ' sBranCode is placed without quotes, so it must hold numeric text.
         mQuery += "and a.brancode=" & sBranCode & " and a.vochtype='" & SqlText(vochtype.Text) & "' "
         mQuery += "and a.vochno='" & SqlText(vochno.Text) & "' "
-        Dim RepTable As New DataTable("RptTable")
+        Dim RepTable As DataTable
         RepTable = getdata(dsnCompType, dsnCompStr, mQuery)
         ' When nothing matches, a message is shown and no report is opened.
         If RepTable.Rows.Count <= 0 Then
@@ -234,13 +234,9 @@ Partial Public Class OEUpdtSQT
     Private Sub cmdSOrd_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSOrd.Click
         ' A sales order can be started only when the form is not in add mode.
         If AddMode <= 0 Then
-            Dim AsmInfo, AsmType As Type
-            Dim dlg, AsmInst As Object
-            Dim MyAsm As System.Reflection.Assembly
-            Dim mRes, msg, AsmName, FormName As String
+            Dim mRes, msg, FormName As String
             Dim errctr As Integer = 0
-            Dim LogOk As Boolean = False
-            msg = "" : errctr = 0 : FormName = "MODOEUPDTSOR" : dlg = New Object
+            msg = "" : errctr = 0 : FormName = "MODOEUPDTSOR"
             mstrPass = ""
             ' The tagged string passes the connection, company, user, year and access to the sales
             ' order form. The branch id and linked branch are always "1".
@@ -268,7 +264,6 @@ Partial Public Class OEUpdtSQT
     End Sub
 
     Private Sub FindGrid_DoubleClick1(ByVal sender As Object, ByVal e As System.EventArgs) Handles FindGrid.DoubleClick
-        Dim dgFind As DataGridView
         Dim sVocNo As String = ""
         Dim mRow As Integer
         ' Nothing happens when no row is selected or when the last row is selected.
@@ -280,10 +275,8 @@ Partial Public Class OEUpdtSQT
             mRow = 1
         End If
         If mRow = 0 Then Exit Sub
-        dgFind = FindGrid
         ' The voucher number is read from the second column of the find grid.
-        sVocNo = dgFind.SelectedRows(0).Cells(1).Value
-        dgFind = Nothing
+        sVocNo = FindGrid.SelectedRows(0).Cells(1).Value
         If Len(Trim(sVocNo)) = 0 Then Exit Sub
         vochno.Text = sVocNo
         ' AddMode is reset to 0 before InitReco runs, so the form returns to view mode for the
